@@ -1,0 +1,48 @@
+Public Class ReadingsTests
+
+    <Fact>
+    Sub J6_ReadingsKeepTheirValuesInMemoryAndInTheFile()
+        Dim File As String = TempFile("center.xml")
+        Dim Center As CenterData = NewCenter()
+        Center.Mappings.Add(5, #3/4/2026#)
+        Dim Map As MapperData = Center.Mappings(5)
+        Map.Readings.Add(2, 6, 0, Values(1), 1.5, 45)
+        Map.Readings.Add(New LaneReadingsData(Map, 3, 9, 1, Values(200), 0.75, 44))
+        Assert.Null(Map.Readings(2))
+        Assert.Throws(Of IndexOutOfRangeException)(Function() Map.Readings(0)(77))
+        Assert.Throws(Of IndexOutOfRangeException)(Function() Map.Readings(0)(-1))
+        Center.SaveXMLFileName(File)
+
+        For Each Readings As LaneReadingsDataCollection In {Map.Readings, New CenterData(File).Mappings(5).Readings}
+            Assert.Equal(2, Readings.Count)
+            Dim R As LaneReadingsData = Readings(0)
+            Assert.Equal({2.0, 6.0, 1.5, 45.0, 1.0, 77.0}, {R.Feet, R.Inches, R.Cross, R.Length, R(0), R(76)})
+            R = Readings(1)
+            Assert.Equal({3.0, 9.0, 0.75, 44.0, 200.0, 276.0}, {R.Feet, R.Inches, R.Cross, R.Length, R(0), R(76)})
+        Next
+    End Sub
+
+    <Fact>
+    Sub J8_DeletedReadingsAreGoneFromTheSavedFile()
+        Dim File As String = TempFile("center.xml")
+        Dim Center As CenterData = NewCenter()
+        Center.Mappings.Add(1, #3/5/2026#)
+        Center.Mappings.Add(2, #3/5/2026#)
+        For NStep As Integer = 0 To 2
+            Center.Mappings(1).Readings.Add(0, NStep, NStep, Values(NStep), 1, 40)
+            Center.Mappings(2).Readings.Add(0, NStep, NStep, Values(NStep), 1, 40)
+        Next
+        Center.Mappings(1).Readings.RemoveStep(1)
+        Center.Mappings(2).Readings.Remove()
+        Center.SaveXMLFileName(File)
+
+        Dim Opened As New CenterData(File)
+        Dim Kept As MapperData = Opened.Mappings(1)
+        Assert.Equal(2, Kept.Readings.Count)
+        Assert.NotNull(Kept.Readings(0))
+        Assert.Null(Kept.Readings(1))
+        Assert.Equal(2.0, Kept.Readings(2).Inches)
+        Assert.Equal(0, Opened.Mappings(2).Readings.Count)
+    End Sub
+
+End Class
