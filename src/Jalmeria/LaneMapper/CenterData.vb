@@ -65,7 +65,7 @@ Public Class CenterData
         For Each MapperDr In DTable.Rows
             ' The id-taking MapperData constructor adds no row and raises the shared id counter to
             ' at least this id.
-            NewMapperData = New MapperData(Me, MapperDr.Item("id"), MapperDr.Item("Lane"), MapperDr.Item("Date"))
+            NewMapperData = New MapperData(Me, MapperDr.Item("id"), MapperDr.Item("Lane"), MapperDr.Item("Date"), MapperDr.Item("Notes"))
 
             ' Readings are linked to their mapper through MapperId.
             For Each LaneReadingsDr In DS.Tables("Readings").Select("MapperId = " & MapperDr.Item("id"))

@@ -31,13 +31,13 @@ Public Class MapperData
     ''' Used when loading. It adds no row, since the file already holds it, and never lowers the
     ''' counter.
     ''' </summary>
-    Friend Sub New(ByVal ParentCenter As CenterData, ByVal Id As Integer, ByVal Lane As Integer, ByVal MapDate As Date)
+    Friend Sub New(ByVal ParentCenter As CenterData, ByVal Id As Integer, ByVal Lane As Integer, ByVal MapDate As Date, ByVal Notes As String)
         _Lane = Lane
         _MapDate = MapDate
         _Id = Id
         _ParentCenter = ParentCenter
-        ' Notes is not read from the file, so it starts empty here.
-        _Notes = ""
+        ' Notes comes from the file's Mappers row.
+        _Notes = Notes
         If _Id > _IdCounter Then
             _IdCounter = _Id
         End If
