@@ -23,6 +23,25 @@ Public Class ReadingsTests
     End Sub
 
     <Fact>
+    Sub J7_EditedReadingsShowInTheReadingAndTheFile()
+        Dim File As String = TempFile("center.xml")
+        Dim Center As CenterData = NewCenter()
+        Center.Mappings.Add(4, #3/6/2026#)
+        Dim Readings As LaneReadingsDataCollection = Center.Mappings(4).Readings
+        Readings.Add(2, 0, 0, Values(1), 1.75, 45)
+        Readings.Add(4, 0, 1, Values(1), 1.75, 45)
+        Readings.Edit(1.25, 50, 0, Values(300))
+        Readings.EditLength(52, 1)
+        Readings.EditCross(0.9, 1)
+        Center.SaveXMLFileName(File)
+
+        For Each Shown As LaneReadingsDataCollection In {Readings, New CenterData(File).Mappings(4).Readings}
+            Assert.Equal({1.25, 50.0, 300.0, 376.0}, {Shown(0).Cross, Shown(0).Length, Shown(0)(0), Shown(0)(76)})
+            Assert.Equal({0.9, 52.0}, {Shown(1).Cross, Shown(1).Length})
+        Next
+    End Sub
+
+    <Fact>
     Sub J8_DeletedReadingsAreGoneFromTheSavedFile()
         Dim File As String = TempFile("center.xml")
         Dim Center As CenterData = NewCenter()

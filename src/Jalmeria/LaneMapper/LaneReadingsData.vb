@@ -139,12 +139,13 @@ Public Class LaneReadingsData
     End Sub
 
     ''' <summary>
-    ''' Updates the row only; the Length field keeps its value.
+    ''' Updates the row and, as Edit does, the Length field where the row is found.
     ''' </summary>
     Friend Sub EditLength(ByVal Length As Double)
         With _ParentMapper.Center._MapperDs
             Dim DR As DataRow
             For Each DR In .Tables("Readings").Select("Step=" & _Step & " and MapperID=" & _ParentMapper.Id)
+                _Length = Length
                 DR.BeginEdit()
                 DR.Item("Length") = Length
                 DR.EndEdit()
@@ -154,12 +155,13 @@ Public Class LaneReadingsData
     End Sub
 
     ''' <summary>
-    ''' Updates the row only; the Cross field keeps its value.
+    ''' Updates the row and, as Edit does, the Cross field where the row is found.
     ''' </summary>
     Friend Sub EditCross(ByVal Cross As Double)
         With _ParentMapper.Center._MapperDs
             Dim DR As DataRow
             For Each DR In .Tables("Readings").Select("Step=" & _Step & " and MapperID=" & _ParentMapper.Id)
+                _Cross = Cross
                 DR.BeginEdit()
                 DR.Item("Cross") = Cross
                 DR.EndEdit()
