@@ -320,13 +320,13 @@ Public Class MapperDataSet
     End Sub
 
     ''' <summary>
-    ''' Empties every table in the order they were added (Centers, Mappers, Readings). Table and
-    ''' column definitions stay in place.
+    ''' Empties every table, children first (Readings, Mappers, Centers), so no Readings row is
+    ''' left pointing at a cleared Mappers row. Table and column definitions stay in place.
     ''' </summary>
     Sub ClearTables()
-        Dim dt As DataTable
-        For Each dt In Tables
-            dt.Clear()
+        Dim i As Integer
+        For i = Tables.Count - 1 To 0 Step -1
+            Tables(i).Clear()
         Next
     End Sub
 
