@@ -53,8 +53,8 @@ Public Class MapperDataCollection
     End Sub
 
     ''' <summary>
-    ''' Removes the map at Index along with its readings and Mappers rows, rebuilds the maps that
-    ''' followed it from their lane and date, and then saves once.
+    ''' Removes the map at Index along with its readings and Mappers rows, puts the maps that
+    ''' followed it back with their rows written again, and then saves once.
     ''' </summary>
     Public Sub Remove(ByVal Index As Integer)
         Dim TempCol As New MapperDataCollection(_ParentCenter)
@@ -65,7 +65,7 @@ Public Class MapperDataCollection
         Dim i As Integer
         For i = Index To dictionary.Count - 1
             ' Maps after Index are copied out before their readings and rows are deleted. This
-            ' keeps their lane and date for adding back below.
+            ' keeps them for adding back below.
             If i > Index Then
                 TempCol.Add(Me.Item(i))
             End If
@@ -76,12 +76,11 @@ Public Class MapperDataCollection
                     dr.Delete()
                 Next
             End With
-            dictionary.Remove(CType(i, String))
         Next
+        dictionary.RemoveRange(Index, dictionary.Count - Index)
         For i = 0 To TempCol.Count - 1
-            ' Re-adding builds a new MapperData from lane and date only. Anything else is left to
-            ' RewriteMapData on the old object.
-            Add(TempCol.Item(i).Lane, TempCol.Item(i).MapDate)
+            ' The same MapperData goes back, and RewriteMapData writes its rows again under its id.
+            Add(TempCol.Item(i))
             TempCol.Item(i).RewriteMapData()
         Next
         _ParentCenter.GenerateXML = True
