@@ -34,6 +34,8 @@ Public Class MappingTests
             Center.Mappings(Lane).Readings.Add(0, 0, 0, Values(Lane), 1, 40)
             Center.Mappings(Lane).Readings.Add(2, 0, 1, Values(Lane), 1, 40)
         Next
+        ' Lane 9 then holds steps 0, 1 and 3, so step 3 is not at its list position.
+        Center.Mappings(9).Readings.Add(6, 0, 3, Values(90), 1, 40)
         Center.SaveXMLFileName(File)
 
         Dim Opened As New CenterData(File)
@@ -46,8 +48,8 @@ Public Class MappingTests
             Assert.Null(Shown.Mappings(3))
             Assert.Equal({7, 9}, {Shown.Mappings.Item(0).Lane, Shown.Mappings.Item(1).Lane})
             Assert.Equal({"lane 7", "lane 9"}, {Shown.Mappings(7).Notes, Shown.Mappings(9).Notes})
-            Assert.Equal({3, 2}, {Shown.Mappings(7).Readings.Count, Shown.Mappings(9).Readings.Count})
-            Assert.Equal({70.0, 9.0, 41.0}, {Shown.Mappings(7).Readings(2)(0), Shown.Mappings(9).Readings(1)(0), Shown.Mappings(9).Readings(1).Length})
+            Assert.Equal({3, 3}, {Shown.Mappings(7).Readings.Count, Shown.Mappings(9).Readings.Count})
+            Assert.Equal({70.0, 9.0, 41.0, 90.0}, {Shown.Mappings(7).Readings(2)(0), Shown.Mappings(9).Readings(1)(0), Shown.Mappings(9).Readings(1).Length, Shown.Mappings(9).Readings(3)(0)})
         Next
 
         Dim Reopened As New CenterData(File)
@@ -56,7 +58,7 @@ Public Class MappingTests
         Dim Last As New CenterData(File)
         Assert.Equal(1, Last.Mappings.Count)
         Assert.Equal("lane 9", Last.Mappings(9).Notes)
-        Assert.Equal(2, Last.Mappings(9).Readings.Count)
+        Assert.Equal(3, Last.Mappings(9).Readings.Count)
     End Sub
 
 End Class

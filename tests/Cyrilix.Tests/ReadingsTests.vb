@@ -45,14 +45,22 @@ Public Class ReadingsTests
     Sub J8_DeletedReadingsAreGoneFromTheSavedFile()
         Dim File As String = TempFile("center.xml")
         Dim Center As CenterData = NewCenter()
-        Center.Mappings.Add(1, #3/5/2026#)
-        Center.Mappings.Add(2, #3/5/2026#)
+        For Lane As Integer = 1 To 4
+            Center.Mappings.Add(Lane, #3/5/2026#)
+        Next
         For NStep As Integer = 0 To 2
             Center.Mappings(1).Readings.Add(0, NStep, NStep, Values(NStep), 1, 40)
             Center.Mappings(2).Readings.Add(0, NStep, NStep, Values(NStep), 1, 40)
         Next
+        ' Lanes 3 and 4 hold steps 2 and 4 only, so no step equals a list position.
+        For Each NStep As Integer In {2, 4}
+            Center.Mappings(3).Readings.Add(0, NStep, NStep, Values(NStep), 1, 40)
+            Center.Mappings(4).Readings.Add(0, NStep, NStep, Values(NStep), 1, 40)
+        Next
         Center.Mappings(1).Readings.RemoveStep(1)
         Center.Mappings(2).Readings.Remove()
+        Center.Mappings(3).Readings.RemoveStep(2)
+        Center.Mappings(4).Readings.Remove()
         Center.SaveXMLFileName(File)
 
         Dim Opened As New CenterData(File)
@@ -62,6 +70,9 @@ Public Class ReadingsTests
         Assert.Null(Kept.Readings(1))
         Assert.Equal(2.0, Kept.Readings(2).Inches)
         Assert.Equal(0, Opened.Mappings(2).Readings.Count)
+        Assert.Null(Opened.Mappings(3).Readings(2))
+        Assert.NotNull(Opened.Mappings(3).Readings(4))
+        Assert.Equal(0, Opened.Mappings(4).Readings.Count)
     End Sub
 
 End Class

@@ -4,7 +4,7 @@ Namespace Jalmeria.LaneMapper
 ''' </summary>
 Public Class LaneReadingsDataCollection
     Private _ParentMapper As MapperData
-    Private dictionary As New ArrayList
+    Friend dictionary As New ArrayList
 
     Friend Sub New(ByVal ParentMapper As MapperData)
         _ParentMapper = ParentMapper
@@ -54,10 +54,10 @@ Public Class LaneReadingsDataCollection
         Dim DR As DataRow
         Dim T As Integer
         For T = 0 To dictionary.Count - 1
-            ' Me(T) looks up by step, so T acts as a step number from 0 to Count - 1.
-            If Not IsNothing(Me(T)) Then
+            ' T is a list position, so every reading's step is deleted whatever its number.
+            If Not IsNothing(dictionary.Item(T)) Then
                 With _ParentMapper.Center._MapperDs
-                    For Each DR In .Tables("Readings").Select("Step=" & Item(T).Step & " and MapperID=" & _ParentMapper.Id)
+                    For Each DR In .Tables("Readings").Select("Step=" & DirectCast(dictionary.Item(T), LaneReadingsData).Step & " and MapperID=" & _ParentMapper.Id)
                         DR.Delete()
                     Next
                 End With
@@ -71,7 +71,7 @@ Public Class LaneReadingsDataCollection
         Dim DR As DataRow
         Dim T As Integer
         For T = 0 To dictionary.Count - 1
-            If Not IsNothing(Me(T)) Then
+            If DirectCast(dictionary.Item(T), LaneReadingsData).Step = NStep Then
                 With _ParentMapper.Center._MapperDs
                     For Each DR In .Tables("Readings").Select("Step=" & NStep & " and MapperID=" & _ParentMapper.Id)
                         DR.Delete()

@@ -134,9 +134,9 @@ Public Class MapperData
         AddMapRow()
         Dim T As Integer
         For T = 0 To Readings.Count - 1
-            ' Item takes a step number, so this rewrites readings with Step 0 to Count - 1.
-            If Not IsNothing(Readings.Item(T)) Then
-                Readings.Item(T).AddReadRow()
+            ' T is a list position, so every reading is rewritten whatever its step number.
+            If Not IsNothing(Readings.dictionary.Item(T)) Then
+                DirectCast(Readings.dictionary.Item(T), LaneReadingsData).AddReadRow()
             End If
         Next
     End Sub
