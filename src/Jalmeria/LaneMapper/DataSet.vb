@@ -111,7 +111,7 @@ Public Class MapperDataCollection
     ''' C:\Lanes\Mapper.exe gives C:\Lanes\.
     ''' </summary>
     Function AppPath() As String
-        Dim appname As [String] = System.Reflection.Assembly.GetEntryAssembly().Location
+        Dim appname As String = System.Reflection.Assembly.GetEntryAssembly().Location
         Dim folder As String = System.IO.Path.GetDirectoryName(appname)
         folder &= "\"
         Return folder
