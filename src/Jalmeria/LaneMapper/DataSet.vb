@@ -19,10 +19,10 @@ Public Class MapperDataCollection
     ''' </summary>
     Default Public ReadOnly Property ItemByLane(ByVal Lane As Integer) As MapperData
         Get
-            Dim Count As Integer
-            For Count = 0 To Me.Count - 1
-                If Me.Item(Count).Lane = Lane Then
-                    Return dictionary.Item(Count)
+            Dim i As Integer
+            For i = 0 To Count - 1
+                If Me.Item(i).Lane = Lane Then
+                    Return dictionary.Item(i)
                 End If
             Next
             Return Nothing

@@ -27,8 +27,8 @@ Public Class LaneReadingsDataCollection
     End Property
 
     Public Sub Add(ByVal Feet As Double, ByVal Inches As Double, ByVal NStep As Integer, ByVal D() As Double, ByVal Cross As Double, ByVal Length As Double)
-        Dim NewLaneMapperData As New LaneReadingsData(_ParentMapper, Feet, Inches, NStep, D, Cross, Length)
-        dictionary.Add(NewLaneMapperData)
+        Dim NewLaneReadingsData As New LaneReadingsData(_ParentMapper, Feet, Inches, NStep, D, Cross, Length)
+        dictionary.Add(NewLaneReadingsData)
     End Sub
 
     ''' <summary>
