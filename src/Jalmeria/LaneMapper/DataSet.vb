@@ -8,7 +8,7 @@ Public Class MapperDataCollection
     ''' Plain ArrayList of MapperData kept in insertion order. The list position, not the lane, is
     ''' the index that Item and Remove use.
     ''' </summary>
-    Dim dictionary As New ArrayList
+    Dim InnerList As New ArrayList
     Public Sub New(ByVal ParentCenter As CenterData)
         _ParentCenter = ParentCenter
     End Sub
@@ -22,7 +22,7 @@ Public Class MapperDataCollection
             Dim i As Integer
             For i = 0 To Count - 1
                 If Me.Item(i).Lane = Lane Then
-                    Return dictionary.Item(i)
+                    Return InnerList.Item(i)
                 End If
             Next
             Return Nothing
@@ -31,13 +31,13 @@ Public Class MapperDataCollection
 
     Public ReadOnly Property Item(ByVal Index As Integer) As MapperData
         Get
-            Return dictionary(Index)
+            Return InnerList(Index)
         End Get
     End Property
 
     Public ReadOnly Property Count() As Integer
         Get
-            Return dictionary.Count
+            Return InnerList.Count
         End Get
     End Property
 
@@ -45,11 +45,11 @@ Public Class MapperDataCollection
         Dim NewMapper As MapperData
         NewMapper = New MapperData(_ParentCenter, Lane, MapDate)
         ' Inserting at Count appends, so a new map always goes to the end of the list.
-        dictionary.Insert(Count, NewMapper)
+        InnerList.Insert(Count, NewMapper)
     End Sub
 
     Friend Sub Add(ByVal Map As MapperData)
-        dictionary.Insert(Count, Map)
+        InnerList.Insert(Count, Map)
     End Sub
 
     ''' <summary>
@@ -63,7 +63,7 @@ Public Class MapperDataCollection
         _ParentCenter.GenerateXML = False
         Dim dr As DataRow
         Dim i As Integer
-        For i = Index To dictionary.Count - 1
+        For i = Index To InnerList.Count - 1
             ' Maps after Index are copied out before their readings and rows are deleted. This
             ' keeps them for adding back below.
             If i > Index Then
@@ -77,7 +77,7 @@ Public Class MapperDataCollection
                 Next
             End With
         Next
-        dictionary.RemoveRange(Index, dictionary.Count - Index)
+        InnerList.RemoveRange(Index, InnerList.Count - Index)
         For i = 0 To TempCol.Count - 1
             ' The same MapperData goes back, and RewriteMapData writes its rows again under its id.
             Add(TempCol.Item(i))
@@ -102,7 +102,7 @@ Public Class MapperDataCollection
             Next
         End With
         ' ArrayList.Remove drops the first element equal to the given object.
-        dictionary.Remove(Me.Item(Index))
+        InnerList.Remove(Me.Item(Index))
         _ParentCenter.GenerateXML = True
     End Sub
 

@@ -4,7 +4,7 @@ Namespace Jalmeria.LaneMapper
 ''' </summary>
 Public Class LaneReadingsDataCollection
     Private _ParentMapper As MapperData
-    Friend dictionary As New ArrayList
+    Friend InnerList As New ArrayList
 
     Friend Sub New(ByVal ParentMapper As MapperData)
         _ParentMapper = ParentMapper
@@ -17,9 +17,9 @@ Public Class LaneReadingsDataCollection
     Default Public ReadOnly Property Item(ByVal NStep As Integer) As LaneReadingsData
         Get
             Dim T As Integer
-            For T = 0 To dictionary.Count - 1
-                If DirectCast(dictionary.Item(T), LaneReadingsData).Step = NStep Then
-                    Return dictionary.Item(T)
+            For T = 0 To InnerList.Count - 1
+                If DirectCast(InnerList.Item(T), LaneReadingsData).Step = NStep Then
+                    Return InnerList.Item(T)
                 End If
             Next
             Return Nothing
@@ -28,7 +28,7 @@ Public Class LaneReadingsDataCollection
 
     Public Sub Add(ByVal Feet As Double, ByVal Inches As Double, ByVal NStep As Integer, ByVal D() As Double, ByVal Cross As Double, ByVal Length As Double)
         Dim NewLaneReadingsData As New LaneReadingsData(_ParentMapper, Feet, Inches, NStep, D, Cross, Length)
-        dictionary.Add(NewLaneReadingsData)
+        InnerList.Add(NewLaneReadingsData)
     End Sub
 
     ''' <summary>
@@ -36,14 +36,14 @@ Public Class LaneReadingsDataCollection
     ''' </summary>
     Public Sub Add(ByVal LaneReading As LaneReadingsData)
         Try
-            dictionary.Add(LaneReading)
+            InnerList.Add(LaneReading)
         Catch ex As Exception
         End Try
     End Sub
 
     Public ReadOnly Property Count() As Integer
         Get
-            Return dictionary.Count
+            Return InnerList.Count
         End Get
     End Property
 
@@ -53,11 +53,11 @@ Public Class LaneReadingsDataCollection
     Public Sub Remove()
         Dim DR As DataRow
         Dim T As Integer
-        For T = 0 To dictionary.Count - 1
+        For T = 0 To InnerList.Count - 1
             ' T is a list position, so every reading's step is deleted whatever its number.
-            If Not IsNothing(dictionary.Item(T)) Then
+            If Not IsNothing(InnerList.Item(T)) Then
                 With _ParentMapper.Center._MapperDs
-                    For Each DR In .Tables("Readings").Select("Step=" & DirectCast(dictionary.Item(T), LaneReadingsData).Step & " and MapperID=" & _ParentMapper.Id)
+                    For Each DR In .Tables("Readings").Select("Step=" & DirectCast(InnerList.Item(T), LaneReadingsData).Step & " and MapperID=" & _ParentMapper.Id)
                         DR.Delete()
                     Next
                 End With
@@ -70,8 +70,8 @@ Public Class LaneReadingsDataCollection
     Public Sub RemoveStep(ByVal NStep As Integer)
         Dim DR As DataRow
         Dim T As Integer
-        For T = 0 To dictionary.Count - 1
-            If DirectCast(dictionary.Item(T), LaneReadingsData).Step = NStep Then
+        For T = 0 To InnerList.Count - 1
+            If DirectCast(InnerList.Item(T), LaneReadingsData).Step = NStep Then
                 With _ParentMapper.Center._MapperDs
                     For Each DR In .Tables("Readings").Select("Step=" & NStep & " and MapperID=" & _ParentMapper.Id)
                         DR.Delete()

@@ -135,8 +135,8 @@ Public Class MapperData
         Dim T As Integer
         For T = 0 To Readings.Count - 1
             ' T is a list position, so every reading is rewritten whatever its step number.
-            If Not IsNothing(Readings.dictionary.Item(T)) Then
-                DirectCast(Readings.dictionary.Item(T), LaneReadingsData).AddReadRow()
+            If Not IsNothing(Readings.InnerList.Item(T)) Then
+                DirectCast(Readings.InnerList.Item(T), LaneReadingsData).AddReadRow()
             End If
         Next
     End Sub
